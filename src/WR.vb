@@ -1,0 +1,55 @@
+Imports System.IO
+
+Public Class WR
+    Public Property FileName As String = ""
+    Public Property FileValue As String = ""
+    Private FF As New Ford
+    Public Sub Append()
+        BulidFords()
+        writetext(1)
+    End Sub
+    Public Sub Create()
+        BulidFords()
+        writetext(2)
+    End Sub
+    Private Sub BulidFords()
+        If Not FF.blnFileExist(FileName) Then
+            Dim iss As Integer = 1
+            Dim ins As Integer = 1
+            While iss < InStrRev(FileName, "\")
+                iss = InStr(iss + 1, FileName, "\")
+                Dim createpath As String = Left(FileName, iss - 1)
+                If Not FF.blnFileExist(createpath) Then
+                    FF.BulidFord(createpath)
+                End If
+                ins += 1
+                If ins > 50 Then
+                    Exit While
+                End If
+            End While
+        End If
+    End Sub
+    Public Sub writetext(ByVal opi As Object)
+        Try
+            Dim PathFileName As String = FileName
+            If PathFileName = "" Then : Exit Sub : End If
+            Dim f As FileMode
+            Dim FS As FileStream
+            Select Case opi
+                Case 1 : f = FileMode.Append
+                Case 2 : f = FileMode.Create
+                Case 3 : f = FileMode.Open
+                Case Else : f = FileMode.Create
+            End Select
+            FS = New FileStream(PathFileName, f)
+            Dim Sw As New StreamWriter(FS)
+            Sw.WriteLine(FileValue)
+            Sw.Close()
+            FS.Close()
+            FS = Nothing
+            f = Nothing
+        Catch ex As Exception
+            ex = Nothing
+        End Try
+    End Sub
+End Class
