@@ -19,7 +19,7 @@ Public Class GetCh
     ' Auto-implemented
     Public Property HanA As String = "爱情像个坟墓"
     ' Auto-implemented
-    Private Server As String = New MyDes().decrypt("")
+    Public Property Server As String = New MyDes().decrypt("")
     Public Sub run()
         While (Cid > 0)
             If (Cid <> id) Then

@@ -7,7 +7,7 @@ Public Class TimerTh
 
     End Sub
     Public Sub New(ByVal int As Integer)
-
+        sInt = int
     End Sub
     Public Sub Sleep()
         Thread.Sleep(sInt)

@@ -19,6 +19,10 @@ Public Class UpData
         AddHandler myWebclient.DownloadProgressChanged, AddressOf MyWebclient_DownloadProgressChanged
         AddHandler myWebclient.DownloadFileCompleted, AddressOf myWebclient_DownloadFileCompleted
     End Sub
+    Public Sub Run()
+        FileName = Files(RunNums)
+        UpdataStar()
+    End Sub
     Private Sub UpdataStar()
         If InStr(FileName, "/") > 0 Then
             Dim arr As Array = Split(FileName, "/")
@@ -44,14 +48,13 @@ Public Class UpData
 
     Private Sub myWebclient_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
         Try
-            FileName = Files(RunNums)
+            RunNums += 1
             If RunNums > Files.Count - 1 And RunTimes = False Then
                 RunTimes = True
                 Process.Start(System.AppDomain.CurrentDomain.BaseDirectory + SoftMain)
                 RaiseEvent ReAct("Over")
-                RunNums += 1
             Else
-
+                FileName = Files(RunNums)
                 UpdataStar()
             End If
         Catch ex As Exception
