@@ -50,7 +50,7 @@ Public Class FileJobsTests
             File.WriteAllText(Path.Combine(dir, name), name)
         Next
         File.SetLastWriteTime(Path.Combine(dir, "a.dll"), Now.AddHours(-1))
-        Dim helper As New ZipHelper(dir)
+        Dim helper As New ZipHelper()
         Dim result As Object = Nothing
         Dim boxes As List(Of String) = BoxTexts(Sub() result = helper.GetAllFile(dir))
         Assert.Equal(6, boxes.Count)

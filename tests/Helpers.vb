@@ -10,17 +10,22 @@ Module Helpers
     ''' </summary>
     Function BoxTexts(ByVal job As Action) As List(Of String)
         Dim seen As New List(Of String)
+        Dim closed As New HashSet(Of Form)
         Dim done As Boolean = False
         Dim closer As New Thread(
             Sub()
                 While Not done
-                    For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
-                        Dim text As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                        If text IsNot Nothing AndAlso box.IsHandleCreated Then
-                            seen.Add(text.GetValue(box))
-                            box.Invoke(Sub() box.Close())
-                        End If
-                    Next
+                    Try
+                        For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
+                            Dim text As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                            If text IsNot Nothing AndAlso box.IsHandleCreated AndAlso closed.Add(box) Then
+                                seen.Add(text.GetValue(box))
+                                box.Invoke(Sub() box.Close())
+                            End If
+                        Next
+                    Catch ex As InvalidOperationException
+                        ' The list of forms changed while it was read: read it again.
+                    End Try
                     Thread.Sleep(50)
                 End While
             End Sub)
