@@ -21,10 +21,11 @@ Public Class GetCh
     ' Auto-implemented
     Public Property Server As String = New MyDes().decrypt("")
     Public Sub run()
+        Dim asked As Integer = 0
         While (Cid > 0)
-            If (Cid <> id) Then
+            If (Cid <> asked) Then
                 GetOne("")
-                id = Cid
+                asked = Cid
                 Threading.Thread.Sleep(2500)
             End If
         End While
@@ -65,10 +66,10 @@ Public Class GetCh
         Next
     End Sub
     Private Sub St_ReCh(ByVal Ch As Hanzi)
-        id += 1
-        RaiseEvent ReSta("汉字<" & Ch.Han & ">笔画读取完成，完成总进度：" & id & "/" & HanA.Length)
+        Dim done As Integer = Interlocked.Increment(id)
+        RaiseEvent ReSta("汉字<" & Ch.Han & ">笔画读取完成，完成总进度：" & done & "/" & HanA.Length)
         RaiseEvent ReCh(Ch)
-        If (id >= HanA.Length) Then
+        If (done >= HanA.Length) Then
             RaiseEvent ReSta("笔画拆解全部结束")
         End If
     End Sub
@@ -85,13 +86,13 @@ Public Class GetCh
     End Sub
     Private Sub post_ReGet(ByVal str As String)
         Try
-            id += 1
+            Dim done As Integer = Interlocked.Increment(id)
             Dim ch As Hanzi = JsonConvert.DeserializeObject(Of Hanzi)(str)
-            RaiseEvent ReSta("汉字<" & ch.Han & ">笔画拆解完成，完成总进度：" & id & "/" & HanA.Length)
+            RaiseEvent ReSta("汉字<" & ch.Han & ">笔画拆解完成，完成总进度：" & done & "/" & HanA.Length)
             System.Diagnostics.Trace.WriteLine(ch.Path)
             RaiseEvent ReCh(ch)
             saveCh(ch)
-            If (id >= HanA.Length) Then
+            If (done >= HanA.Length) Then
                 RaiseEvent ReSta("笔画拆解全部结束")
             End If
         Catch ex As Exception

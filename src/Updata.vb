@@ -48,6 +48,7 @@ Public Class UpData
 
     Private Sub myWebclient_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
         Try
+            If e.Error IsNot Nothing Then Throw e.Error
             RunNums += 1
             If RunNums > Files.Count - 1 And RunTimes = False Then
                 RunTimes = True
@@ -58,6 +59,7 @@ Public Class UpData
                 UpdataStar()
             End If
         Catch ex As Exception
+            RaiseEvent ReAct(ex.Message)
         End Try
     End Sub
     Private Sub EndMySub()

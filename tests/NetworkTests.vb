@@ -75,9 +75,10 @@ Public Class NetworkTests
         Dim th As New Thread(AddressOf follow.run) With {.IsBackground = True}
         th.Start()
         Assert.True(WaitFor(Function() followed.Count > 0))
+        Thread.Sleep(3500)
         follow.Cid = 0
         Assert.True(th.Join(5000))
-        Assert.Equal("水4", Strokes(followed.Take(1)))
+        Assert.Equal("水4", Strokes(followed))
     End Sub
 
     <Fact>
@@ -149,5 +150,15 @@ Public Class NetworkTests
         Assert.Equal({"Over"}, acts)
         Assert.Equal("a", File.ReadAllText(Path.Combine(AppDir, "upd-a.txt")))
         Assert.Equal("b", File.ReadAllText(Path.Combine(AppDir, "upd-sub/b.txt")))
+
+        File.Delete(AppDir & "upd-main.sh.started")
+        Dim failing As New UpData With {.Website = Fx.Url, .Files = New List(Of String) From {"upd-none.txt"}, .SoftMain = "upd-main.sh"}
+        Dim failActs As New ConcurrentQueue(Of String)
+        AddHandler failing.ReAct, AddressOf failActs.Enqueue
+        failing.Run()
+        Assert.True(WaitFor(Function() failActs.Count > 0))
+        Thread.Sleep(1000)
+        Assert.DoesNotContain("Over", failActs)
+        Assert.False(File.Exists(AppDir & "upd-main.sh.started"))
     End Sub
 End Class
