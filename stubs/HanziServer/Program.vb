@@ -21,28 +21,33 @@ Module Program
             Console.WriteLine(ctx.Request.HttpMethod & " " & ctx.Request.RawUrl)
             Dim status As Integer = 404
             Dim body As Byte() = {}
-            If ctx.Request.HttpMethod = "POST" Then
-                Dim form As New Dictionary(Of String, String)
-                For Each pair As String In New StreamReader(ctx.Request.InputStream).ReadToEnd().Split("&"c)
-                    Dim kv As String() = pair.Split("="c)
-                    form(WebUtility.UrlDecode(kv(0))) = WebUtility.UrlDecode(If(kv.Length > 1, kv(1), ""))
-                Next
-                Dim han As String = form("char")
-                If han = "" Then han = Char.ConvertFromUtf32(CInt(form("Path")))
-                Dim file As String = Path.Combine(dataDir, han & ".json")
-                If form("Action") = "Hanzi" AndAlso System.IO.File.Exists(file) Then
-                    Dim strokes As JToken = JObject.Parse(System.IO.File.ReadAllText(file))("strokes")
-                    Dim zi = New With {.Id = Char.ConvertToUtf32(han, 0), .Han = han, .Path = String.Join(" ", strokes.Values(Of String)())}
-                    status = 200
-                    body = Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(zi))
+            ' A request that names no file, such as Path=0 sent while GetCh.run stops, is answered 404.
+            Try
+                If ctx.Request.HttpMethod = "POST" Then
+                    Dim form As New Dictionary(Of String, String)
+                    For Each pair As String In New StreamReader(ctx.Request.InputStream).ReadToEnd().Split("&"c)
+                        Dim kv As String() = pair.Split("="c)
+                        form(WebUtility.UrlDecode(kv(0))) = WebUtility.UrlDecode(If(kv.Length > 1, kv(1), ""))
+                    Next
+                    Dim han As String = form("char")
+                    If han = "" Then han = Char.ConvertFromUtf32(CInt(form("Path")))
+                    Dim file As String = Path.Combine(dataDir, han & ".json")
+                    If form("Action") = "Hanzi" AndAlso System.IO.File.Exists(file) Then
+                        Dim strokes As JToken = JObject.Parse(System.IO.File.ReadAllText(file))("strokes")
+                        Dim zi = New With {.Id = Char.ConvertToUtf32(han, 0), .Han = han, .Path = String.Join(" ", strokes.Values(Of String)())}
+                        status = 200
+                        body = Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(zi))
+                    End If
+                Else
+                    Dim file As String = Path.Combine(args(1), Uri.UnescapeDataString(ctx.Request.Url.AbsolutePath).TrimStart("/"c))
+                    If System.IO.File.Exists(file) Then
+                        status = 200
+                        body = System.IO.File.ReadAllBytes(file)
+                    End If
                 End If
-            Else
-                Dim file As String = Path.Combine(args(1), Uri.UnescapeDataString(ctx.Request.Url.AbsolutePath).TrimStart("/"c))
-                If System.IO.File.Exists(file) Then
-                    status = 200
-                    body = System.IO.File.ReadAllBytes(file)
-                End If
-            End If
+            Catch ex As Exception
+                Console.Error.WriteLine(ex.Message)
+            End Try
             ctx.Response.StatusCode = status
             ctx.Response.OutputStream.Write(body, 0, body.Length)
             ctx.Response.Close()
