@@ -134,7 +134,7 @@ Public Class NetworkTests
         Directory.CreateDirectory(Path.Combine(Fx.Folder, "upd-sub"))
         File.WriteAllText(Path.Combine(Fx.Folder, "upd-a.txt"), "a")
         File.WriteAllText(Path.Combine(Fx.Folder, "upd-sub", "b.txt"), "b")
-        For Each old In {"upd-a.txt", AppDir & "upd-main.sh.started"}
+        For Each old In {"upd-a.txt", "upd-main.sh.started"}
             File.Delete(Path.Combine(AppDir, old))
         Next
         If Directory.Exists(Path.Combine(AppDir, "upd-sub")) Then Directory.Delete(Path.Combine(AppDir, "upd-sub"), True)
