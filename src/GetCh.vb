@@ -12,13 +12,9 @@ Public Class GetCh
     Public Event ReSta(ByVal s As String)
     Public Event ReSty(ByVal p As String)
     Public Property Cid As Integer = 1
-    ' Auto-implemented
     Public Property Pid As String = ""
-    ' Auto-implemented
     Public Property Typ As String = "GetCh"
-    ' Auto-implemented
     Public Property HanA As String = "爱情像个坟墓"
-    ' Auto-implemented
     Public Property Server As String = New MyDes().decrypt("")
     Public Sub run()
         Dim asked As Integer = 0

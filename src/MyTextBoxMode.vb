@@ -1,6 +1,3 @@
-''' <summary>
-''' Values count up from 0 in declaration order.
-''' </summary>
 Public Enum MyTextBoxMode As UInteger
     ''' <summary>
     ''' 普通模式
