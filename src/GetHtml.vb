@@ -28,7 +28,7 @@ Public Class GetHtml
             response.Close()
             myStreamReader.Close()
         Catch ex As Exception
-            strHTML = "ERROR! " & ex.Message.ToString
+            strHTML = "ERROR! " & ex.Message
         End Try
 
         Return strHTML

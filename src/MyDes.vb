@@ -72,8 +72,6 @@ Public Class MyDes
 
             Dim myEnc As New Encryptor(Mid(Skey, (Len(Skey) - 8) / 2, 8))
 
-            Dim Sp As New Spage
-
             Dim SpStr As String
 
             SpStr = decrypt(myEnc.EncGetFile(Fname))
@@ -241,21 +239,21 @@ End Function
         Dim i As Integer
         Dim BeforeHash() As Byte = New System.Text.ASCIIEncoding().GetBytes(strSource)
         ' Hash运算 
-        Dim AfterHash() As Byte = (System.Security.Cryptography.CryptoConfig.CreateFromName("MD5")).ComputeHash(BeforeHash)
+        Dim AfterHash() As Byte = System.Security.Cryptography.CryptoConfig.CreateFromName("MD5").ComputeHash(BeforeHash)
         ' 转换为16进制 
         Dim strReturn As String = ""
         Select Case Code
             Case 16 ' 16位 
                 For i = 4 To 11
-                    strReturn += Microsoft.VisualBasic.Hex$(AfterHash(i)).PadLeft(2, CType("0", Char)).ToLower()
+                    strReturn += Microsoft.VisualBasic.Hex$(AfterHash(i)).PadLeft(2, "0"c).ToLower()
                 Next
             Case 32 ' 32位 
                 For i = 0 To 15
-                    strReturn += Microsoft.VisualBasic.Hex$(AfterHash(i)).PadLeft(2, CType("0", Char)).ToLower()
+                    strReturn += Microsoft.VisualBasic.Hex$(AfterHash(i)).PadLeft(2, "0"c).ToLower()
                 Next
             Case Else ' 32位 
                 For i = 0 To 15
-                    strReturn += Microsoft.VisualBasic.Hex$(AfterHash(i)).PadLeft(2, CType("0", Char)).ToLower()
+                    strReturn += Microsoft.VisualBasic.Hex$(AfterHash(i)).PadLeft(2, "0"c).ToLower()
                 Next
         End Select
         Return strReturn

@@ -92,9 +92,9 @@ Public Class MyJson
             End If
             Str = desFile.ReadStrFn()
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
-        Return (Str)
+        Return Str
     End Function
 
 
@@ -120,13 +120,10 @@ Public Class MyJson
             str.WriteLine(msg)
             str.Close()
             fs.Close()
-            fs = Nothing
             Return "Fail"
         Catch ex As Exception
             Return "Fail"
-            ex = Nothing
         End Try
-        fm = 0
     End Function
     Private Function GetTxt() As String
         Dim M As String = ""
@@ -136,7 +133,6 @@ Public Class MyJson
             M = GlobalObject.unescape(M)
         Catch ex As Exception
             M = ""
-            ex = Nothing
         End Try
 
         Return M

@@ -40,10 +40,7 @@ Public Class UpData
 
 
     Private Sub MyWebclient_DownloadProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
-        Dim FL As Double
-        FL = e.TotalBytesToReceive
         m_lngDocSize = e.BytesReceived
-        Dim Percent As Integer = e.ProgressPercentage
     End Sub
 
     Private Sub myWebclient_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)

@@ -46,10 +46,7 @@ Public Class WR
             Sw.WriteLine(FileValue)
             Sw.Close()
             FS.Close()
-            FS = Nothing
-            f = Nothing
         Catch ex As Exception
-            ex = Nothing
         End Try
     End Sub
 End Class

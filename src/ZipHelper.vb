@@ -25,9 +25,6 @@ Public Class ZipHelper
     Public Function GetAllFile(p As String)
         Try
 
-            Directory.GetDirectories(p)
-            Directory.GetFiles(p)
-            Directory.GetFileSystemEntries(p)
             Dim dir As DirectoryInfo = New DirectoryInfo(p)
             Dim list As List(Of FileInfo) = New List(Of FileInfo)
             Dim result As List(Of String) = New List(Of String)
