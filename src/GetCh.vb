@@ -6,7 +6,7 @@ Imports CyvoTo.GetHtml
 Imports Newtonsoft.Json
 Imports System.Net.Http
 Public Class GetCh
-    Private id As Integer = 0
+    Private DoneCount As Integer = 0
     Private FordFn As New Ford()
     Public Event ReCh(ByVal zi As Hanzi)
     Public Event ReSta(ByVal s As String)
@@ -27,7 +27,7 @@ Public Class GetCh
         End While
     End Sub
     Public Sub Ch()
-        id = 0
+        DoneCount = 0
         For i As Integer = 1 To HanA.Length
             Dim OneHan As String = Mid(HanA, i, 1)
             RaiseEvent ReSta("正在对汉字<" & OneHan & ">进行笔画拆解")
@@ -37,7 +37,7 @@ Public Class GetCh
     End Sub
     Public Sub r()
         System.Diagnostics.Trace.WriteLine("timed==============================" & Now())
-        id = 0
+        DoneCount = 0
         For i As Integer = 1 To HanA.Length
             Dim OneHan As String = Mid(HanA, i, 1)
             Dim fp As String = AppDomain.CurrentDomain.BaseDirectory & "SplitLib\" & OneHan & ".Han"
@@ -62,7 +62,7 @@ Public Class GetCh
         Next
     End Sub
     Private Sub St_ReCh(ByVal Ch As Hanzi)
-        Dim done As Integer = Interlocked.Increment(id)
+        Dim done As Integer = Interlocked.Increment(DoneCount)
         RaiseEvent ReSta("汉字<" & Ch.Han & ">笔画读取完成，完成总进度：" & done & "/" & HanA.Length)
         RaiseEvent ReCh(Ch)
         If (done >= HanA.Length) Then
@@ -82,7 +82,7 @@ Public Class GetCh
     End Sub
     Private Sub post_ReGet(ByVal str As String)
         Try
-            Dim done As Integer = Interlocked.Increment(id)
+            Dim done As Integer = Interlocked.Increment(DoneCount)
             Dim ch As Hanzi = JsonConvert.DeserializeObject(Of Hanzi)(str)
             RaiseEvent ReSta("汉字<" & ch.Han & ">笔画拆解完成，完成总进度：" & done & "/" & HanA.Length)
             System.Diagnostics.Trace.WriteLine(ch.Path)

@@ -14,11 +14,11 @@ Public Class MyDes
     Public Event ReSt(ByVal St As Spage)
 
     Public Sub New()
-        Skey = GetLove()
+        Skey = GetDefaultKey()
 
     End Sub
     Public Sub New(ByVal str As String, ByVal f As String)
-        Skey = GetLove()
+        Skey = GetDefaultKey()
         InPutS = str
         Fname = f
         Dim Ttxt As New Text(f)
@@ -259,7 +259,7 @@ End Function
         Return strReturn
     End Function
 
-    Private Function GetLove()
+    Private Function GetDefaultKey()
         Return MD5Y("KEY_SEED_PLACEHOLDER", 32)
     End Function
 

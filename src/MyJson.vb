@@ -55,8 +55,8 @@ Public Class MyJson
     Public Sub ReadJson()
         Try
 
-            Dim IJ As Object = DeserializeObject(Of Object)(GetTxt)
-            RaiseEvent ReObj(IJ)
+            Dim JsonObj As Object = DeserializeObject(Of Object)(GetTxt)
+            RaiseEvent ReObj(JsonObj)
         Catch ex As Exception
             MsgBox(ex.ToString())
         End Try
@@ -74,8 +74,8 @@ Public Class MyJson
             Dim M As String = desFile.ReadStrFn()
 
             MsgBox(M)
-            Dim IJ As Object = DeserializeObject(Of Object)(M)
-            RaiseEvent ReObj(IJ)
+            Dim JsonObj As Object = DeserializeObject(Of Object)(M)
+            RaiseEvent ReObj(JsonObj)
 
         Catch ex As Exception
             MsgBox(ex.ToString())

@@ -1,16 +1,16 @@
 Imports System.Threading
 Public Class TimerTh
-    Dim sInt As Integer = 100
+    Dim Interval As Integer = 100
     Public Event StopSleep(ByVal b As Boolean)
     Public Event OneTime(ByVal b As Boolean)
     Public Sub New()
 
     End Sub
     Public Sub New(ByVal int As Integer)
-        sInt = int
+        Interval = int
     End Sub
     Public Sub Sleep()
-        Thread.Sleep(sInt)
+        Thread.Sleep(Interval)
         RaiseEvent StopSleep(True)
     End Sub
     Public Property IsRun() As Boolean
@@ -24,7 +24,7 @@ Public Class TimerTh
     Dim _isRun As Boolean = False
     Public Sub Run()
         While True
-            Thread.Sleep(sInt)
+            Thread.Sleep(Interval)
             If _isRun Then
                 RaiseEvent OneTime(True)
             End If

@@ -5,8 +5,8 @@ Imports System.ComponentModel
 Public Class UpData
     Private SoftName As String = ""
     Private m_lngDocSize As Long
-    Dim RunNums As Integer = 0
-    Dim RunTimes As Boolean = False
+    Dim FileIndex As Integer = 0
+    Dim MainStarted As Boolean = False
     Dim FileName As String = ""
     Dim DiskPath As String = ""
     Dim strURL As String = ""
@@ -20,10 +20,10 @@ Public Class UpData
         AddHandler myWebclient.DownloadFileCompleted, AddressOf myWebclient_DownloadFileCompleted
     End Sub
     Public Sub Run()
-        FileName = Files(RunNums)
-        UpdataStar()
+        FileName = Files(FileIndex)
+        StartDownload()
     End Sub
-    Private Sub UpdataStar()
+    Private Sub StartDownload()
         If InStr(FileName, "/") > 0 Then
             Dim arr As Array = Split(FileName, "/")
             Dim apppath = System.AppDomain.CurrentDomain.BaseDirectory
@@ -46,14 +46,14 @@ Public Class UpData
     Private Sub myWebclient_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
         Try
             If e.Error IsNot Nothing Then Throw e.Error
-            RunNums += 1
-            If RunNums > Files.Count - 1 And RunTimes = False Then
-                RunTimes = True
+            FileIndex += 1
+            If FileIndex > Files.Count - 1 And MainStarted = False Then
+                MainStarted = True
                 Process.Start(System.AppDomain.CurrentDomain.BaseDirectory + SoftMain)
                 RaiseEvent ReAct("Over")
             Else
-                FileName = Files(RunNums)
-                UpdataStar()
+                FileName = Files(FileIndex)
+                StartDownload()
             End If
         Catch ex As Exception
             RaiseEvent ReAct(ex.Message)

@@ -4,8 +4,8 @@ Imports System.Threading
 
 Public Class update
     WithEvents myWebclient As New WebClient
-    Dim RunNums As Integer = 0
-    Dim RunTimes As Boolean = False
+    Dim FileIndex As Integer = 0
+    Dim MainStarted As Boolean = False
     Dim FileNums As Integer = 0
     Dim MainFileName As String
     Dim SoftBuy As Boolean = False
@@ -15,7 +15,7 @@ Public Class update
     Dim Website As String = ""
     Dim SoftMain As String = ""
     Dim version As Integer = 0
-    Private SBarr As Array
+    Private UpdateInfo As Array
     Public Event ReVersion(b As Boolean)
     Public Sub New(ByVal wb As String, ByVal sm As String, ByVal sn As String, ByVal vr As Integer)
         myWebclient.CachePolicy = New System.Net.Cache.RequestCachePolicy(System.Net.Cache.RequestCacheLevel.NoCacheNoStore)
@@ -29,12 +29,12 @@ Public Class update
     End Sub
     Public Sub GetNewVersion()
         While True
-            Dim SendLico As String = "http://www.soft-updates.example/softdown/" + SoftName + "update.html"
+            Dim UpdateUrl As String = "http://www.soft-updates.example/softdown/" + SoftName + "update.html"
             Try
                 Dim RH As New GetHtml
-                Dim RES = RH.GetHTML(SendLico, "utf-8")
-                SBarr = Split(RES, "|")
-                If CInt(SBarr(0)) > version Then
+                Dim RES = RH.GetHTML(UpdateUrl, "utf-8")
+                UpdateInfo = Split(RES, "|")
+                If CInt(UpdateInfo(0)) > version Then
                     RaiseEvent ReVersion(True)
                 Else
                     RaiseEvent ReVersion(False)
