@@ -19,7 +19,7 @@ Module Program
         While True
             Dim ctx As HttpListenerContext = listener.GetContext()
             Console.WriteLine(ctx.Request.HttpMethod & " " & ctx.Request.RawUrl)
-            Dim status As Integer = 404
+            Dim status As Integer = HttpStatusCode.NotFound
             Dim body As Byte() = {}
             ' A request that names no file, such as Path=0 sent while GetCh.run stops, is answered 404.
             Try
@@ -35,13 +35,13 @@ Module Program
                     If form("Action") = "Hanzi" AndAlso System.IO.File.Exists(file) Then
                         Dim strokes As JToken = JObject.Parse(System.IO.File.ReadAllText(file))("strokes")
                         Dim zi = New With {.Id = Char.ConvertToUtf32(han, 0), .Han = han, .Path = String.Join(" ", strokes.Values(Of String)())}
-                        status = 200
+                        status = HttpStatusCode.OK
                         body = Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(zi))
                     End If
                 Else
                     Dim file As String = Path.Combine(args(1), Uri.UnescapeDataString(ctx.Request.Url.AbsolutePath).TrimStart("/"c))
                     If System.IO.File.Exists(file) Then
-                        status = 200
+                        status = HttpStatusCode.OK
                         body = System.IO.File.ReadAllBytes(file)
                     End If
                 End If
