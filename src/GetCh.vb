@@ -7,7 +7,7 @@ Imports Newtonsoft.Json
 Imports System.Net.Http
 Public Class GetCh
     Private DoneCount As Integer = 0
-    Private FordFn As New Ford()
+    Private Folder As New Ford()
     Public Event ReCh(ByVal zi As Hanzi)
     Public Event ReSta(ByVal s As String)
     Public Event ReSty(ByVal p As String)
@@ -41,7 +41,7 @@ Public Class GetCh
         For i As Integer = 1 To HanA.Length
             Dim OneHan As String = Mid(HanA, i, 1)
             Dim fp As String = AppDomain.CurrentDomain.BaseDirectory & "SplitLib\" & OneHan & ".Han"
-            If FordFn.blnFileExist(fp) = False Then
+            If Folder.blnFileExist(fp) = False Then
                 Threading.Thread.Sleep(500)
                 RaiseEvent ReSta("正在对汉字<" & OneHan & ">进行笔画拆解")
                 Dim list As List(Of KeyValuePair(Of String, String)) = New List(Of KeyValuePair(Of String, String))

@@ -3,7 +3,7 @@ Imports System.IO
 Public Class WR
     Public Property FileName As String = ""
     Public Property FileValue As String = ""
-    Private FF As New Ford
+    Private Folder As New Ford
     Public Sub Append()
         BulidFords()
         writetext(1)
@@ -13,17 +13,17 @@ Public Class WR
         writetext(2)
     End Sub
     Private Sub BulidFords()
-        If Not FF.blnFileExist(FileName) Then
-            Dim iss As Integer = 1
-            Dim ins As Integer = 1
-            While iss < InStrRev(FileName, "\")
-                iss = InStr(iss + 1, FileName, "\")
-                Dim createpath As String = Left(FileName, iss - 1)
-                If Not FF.blnFileExist(createpath) Then
-                    FF.BulidFord(createpath)
+        If Not Folder.blnFileExist(FileName) Then
+            Dim slashPos As Integer = 1
+            Dim rounds As Integer = 1
+            While slashPos < InStrRev(FileName, "\")
+                slashPos = InStr(slashPos + 1, FileName, "\")
+                Dim createpath As String = Left(FileName, slashPos - 1)
+                If Not Folder.blnFileExist(createpath) Then
+                    Folder.BulidFord(createpath)
                 End If
-                ins += 1
-                If ins > 50 Then
+                rounds += 1
+                If rounds > 50 Then
                     Exit While
                 End If
             End While
